@@ -121,7 +121,7 @@ namespace ZusiCLIProject.FileLibrary.Zusi3
                 foreach (var str in Streckendateien)
                 {
                     // Routes that are not loaded are skipped and take up no numbers.
-                    if (str is null || str.Datei is null || str.Datei.Content.Strecken is null)
+                    if (str is null || str.Datei is null || str.Datei.Content?.Strecken is null)
                         continue;
                     foreach (var str2 in str.Datei.Content.Strecken)
                     {

@@ -84,7 +84,7 @@ namespace ZusiCLIProject.FileLibrary.Zusi3 {
             get {
                 // Both separators are split on and empty pieces dropped, so "a/b\c.xml" gives
                 // "c.xml" and a trailing separator is ignored.
-                var xPath = Dateiname.Split(new[] {System.IO.Path.DirectorySeparatorChar, System.IO.Path.AltDirectorySeparatorChar}, System.StringSplitOptions.RemoveEmptyEntries);
+                var xPath = Dateiname.Split(new[] {'\\', '/'}, System.StringSplitOptions.RemoveEmptyEntries);
                 if (xPath.Length == 0) return Dateiname;
                 return xPath[xPath.Length - 1];
             }
