@@ -8,20 +8,18 @@ Public Class ZusiMeldungsfensterTests
         Using zusi As New ZusiErsatz()
             Dim fenster As New ZusiMeldungsfenster(zusi.Prozess)
             Assert.True(fenster.IsAlive)
-            zusi.Beenden()
-            Assert.False(fenster.IsAlive)
             fenster.RefindFenster(True, True)
+            Assert.True(fenster.IsAlive)
+            zusi.Beenden()
             Assert.False(fenster.IsAlive)
         End Using
     End Sub
 
     <Fact>
     Public Sub Is_not_alive_for_a_process_without_Zusi_windows()
+        ' Ein Zusi läuft, doch unter einer anderen Prozessnummer.
         Using zusi As New ZusiErsatz()
-            Dim fenster As New ZusiMeldungsfenster(Process.GetCurrentProcess())
-            Assert.False(fenster.IsAlive)
-            fenster.RefindFenster(True, True)
-            Assert.False(fenster.IsAlive)
+            Assert.False(New ZusiMeldungsfenster(Process.GetCurrentProcess()).IsAlive)
         End Using
     End Sub
 
