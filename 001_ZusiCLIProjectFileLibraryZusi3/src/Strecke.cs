@@ -822,7 +822,7 @@ namespace ZusiCLIProject.FileLibrary.Zusi3 {
                 /// Destination ends null when no track has it.
                 /// </summary>
                 public void Reload(Strecke file) {
-                    if(this.Datei == null || this.Datei.Dateiname == "") {
+                    if(this.Datei == null || string.IsNullOrEmpty(this.Datei.Dateiname)) {
                         Destination = file.Get_ReferenzById(ReferenzNr);
                         return;
                     }

@@ -214,11 +214,11 @@ namespace ZusiCLIProject.FileLibrary.Zusi3
 
             public override void WriteString(string text)
             {
-                // The match ignores case, so any string value equal to "true" or "false" is
-                // rewritten as well, not only bool properties. For example, a description that
-                // reads "False" is saved as "0". A null text throws here.
-                if (text.ToLower() == "true") text = "1";
-                else if (text.ToLower() == "false") text = "0";
+                // XmlSerializer writes bool values as lower-case "true" or "false", so only those
+                // are rewritten; a string value that reads exactly so is rewritten as well, but one
+                // such as "False" is kept.
+                if (text == "true") text = "1";
+                else if (text == "false") text = "0";
                 Base.WriteString(text);
             }
 

@@ -92,12 +92,12 @@ namespace ZusiCLIProject.FileLibrary.Zusi3 {
 
         public void Reload(string zusiBasepath, System.Collections.Generic.Dictionary<string, Zusi> buffer) {
             Zusi content = null;
-            // A missing key and a null Dateiname both fall through to the load below; null is
-            // looked up as "" because Dictionary throws on a null key.
+            // A missing key falls through to the load below; a null Dateiname is looked up as ""
+            // because Dictionary throws on a null key.
             if (buffer != null) buffer.TryGetValue(Dateiname ?? "", out content);
-            // A name that is empty or only a separator points at the folder itself, so nothing is
-            // read and Content becomes null.
-            if (content == null && Dateiname != "" && Dateiname != "\\" && Dateiname != "/") {
+            // A name that is null, empty or only a separator points at the folder itself, so
+            // nothing is read and Content becomes null.
+            if (content == null && !string.IsNullOrEmpty(Dateiname) && Dateiname != "\\" && Dateiname != "/") {
                 // The path is joined with a backslash, so a Dateiname such as "a\b.xml" resolves
                 // to zusiBasepath\a\b.xml.
                 var xIn = System.IO.File.OpenRead(zusiBasepath + "\\" + Dateiname);

@@ -35,6 +35,7 @@ namespace ZusiCLIProject.FileLibrary.Zusi3.Tests
         }
 
         [Theory]
+        [InlineData(null)]
         [InlineData("")]
         [InlineData("\\")]
         [InlineData("/")]

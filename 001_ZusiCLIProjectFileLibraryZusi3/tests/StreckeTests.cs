@@ -93,6 +93,9 @@ namespace ZusiCLIProject.FileLibrary.Zusi3.Tests
                 ziel.Datei.Dateiname = "";
                 ziel.Reload(strecke);
                 Assert.Same(strecke.Referenzen[1], ziel.Destination);
+                ziel.Datei.Dateiname = null;
+                ziel.Reload(strecke);
+                Assert.Same(strecke.Referenzen[1], ziel.Destination);
             }
         }
 
