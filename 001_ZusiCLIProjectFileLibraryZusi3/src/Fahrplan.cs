@@ -10,33 +10,33 @@ namespace ZusiCLIProject.FileLibrary.Zusi3
     /// </summary>
     public class Fahrplan
     {
-        private Streckendateieintrag[] ft;
-        private Zugdateieintrag[] fu;
-        private XmlAttribute[] fv;
-        private XmlElement[] fw;
+        private Streckendateieintrag[] streckendateien;
+        private Zugdateieintrag[] zugdateien;
+        private XmlAttribute[] attributes;
+        private XmlElement[] elements;
         [XmlElement("StrModul")]
         public Streckendateieintrag[] Streckendateien
         {
-            get => ft;
-            set => ft = value;
+            get => streckendateien;
+            set => streckendateien = value;
         }
         [XmlElement("Zug")]
         public Zugdateieintrag[] Zugdateien
         {
-            get => fu;
-            set => fu = value;
+            get => zugdateien;
+            set => zugdateien = value;
         }
         [XmlAnyAttribute]
         public XmlAttribute[] Attributes
         {
-            get => fv;
-            set => fv = value;
+            get => attributes;
+            set => attributes = value;
         }
         [XmlAnyElement]
         public XmlElement[] Elements
         {
-            get => fw;
-            set => fw = value;
+            get => elements;
+            set => elements = value;
         }
 
         /// <summary>
@@ -47,44 +47,44 @@ namespace ZusiCLIProject.FileLibrary.Zusi3
         {
             if (Streckendateien == null)
                 return;
-            foreach (var streckendateien in Streckendateien)
+            foreach (var streckendatei in Streckendateien)
             {
-                if (streckendateien is null || streckendateien.Datei is null)
+                if (streckendatei is null || streckendatei.Datei is null)
                     continue;
-                streckendateien.Datei.Reload(zusiBasepath, buffer);
+                streckendatei.Datei.Reload(zusiBasepath, buffer);
             }
         }
         public void LoadStr(string zusiBasepath, Dictionary<string, Zusi> buffer)
         {
             if (Streckendateien == null)
                 return;
-            foreach (var streckendateien in Streckendateien)
+            foreach (var streckendatei in Streckendateien)
             {
-                if (streckendateien is null || streckendateien.Datei is null)
+                if (streckendatei is null || streckendatei.Datei is null)
                     continue;
-                streckendateien.Datei.Load(zusiBasepath, buffer);
+                streckendatei.Datei.Load(zusiBasepath, buffer);
             }
         }
         public void ReloadZug(string zusiBasepath, Dictionary<string, Zusi> buffer)
         {
             if (Zugdateien == null)
                 return;
-            foreach (var zugdateien in Zugdateien)
+            foreach (var zugdatei in Zugdateien)
             {
-                if (zugdateien is null || zugdateien.Datei is null)
+                if (zugdatei is null || zugdatei.Datei is null)
                     continue;
-                zugdateien.Datei.Reload(zusiBasepath, buffer);
+                zugdatei.Datei.Reload(zusiBasepath, buffer);
             }
         }
         public void LoadZug(string zusiBasepath, Dictionary<string, Zusi> buffer)
         {
             if (Zugdateien == null)
                 return;
-            foreach (var zugdateien in Zugdateien)
+            foreach (var zugdatei in Zugdateien)
             {
-                if (zugdateien is null || zugdateien.Datei is null)
+                if (zugdatei is null || zugdatei.Datei is null)
                     continue;
-                zugdateien.Datei.Load(zusiBasepath, buffer);
+                zugdatei.Datei.Load(zusiBasepath, buffer);
             }
         }
 
@@ -156,40 +156,40 @@ namespace ZusiCLIProject.FileLibrary.Zusi3
         /// </summary>
         public class Streckendateieintrag
         {
-            private Datei fz;
-            private Location ga;
-            private Location gb;
-            private XmlAttribute[] gc;
-            private XmlElement[] gd;
+            private Datei datei;
+            private Location location;
+            private Location rotation;
+            private XmlAttribute[] attributes;
+            private XmlElement[] elements;
             [XmlElement("Datei")]
             public Datei Datei
             {
-                get => fz;
-                set => fz = value;
+                get => datei;
+                set => datei = value;
             }
             [XmlElement("p")]
             public Location Locion
             {
-                get => ga;
-                set => ga = value;
+                get => location;
+                set => location = value;
             }
             [XmlElement("phi")]
             public Location Rotaion
             {
-                get => gb;
-                set => gb = value;
+                get => rotation;
+                set => rotation = value;
             }
             [XmlAnyAttribute]
             public XmlAttribute[] Attributes
             {
-                get => gc;
-                set => gc = value;
+                get => attributes;
+                set => attributes = value;
             }
             [XmlAnyElement]
             public XmlElement[] Elements
             {
-                get => gd;
-                set => gd = value;
+                get => elements;
+                set => elements = value;
             }
         }
         /// <summary>
@@ -197,26 +197,26 @@ namespace ZusiCLIProject.FileLibrary.Zusi3
         /// </summary>
         public class Zugdateieintrag
         {
-            private Datei ge;
-            private XmlAttribute[] gf;
-            private XmlElement[] gg;
+            private Datei datei;
+            private XmlAttribute[] attributes;
+            private XmlElement[] elements;
             [XmlElement("Datei")]
             public Datei Datei
             {
-                get => ge;
-                set => ge = value;
+                get => datei;
+                set => datei = value;
             }
             [XmlAnyAttribute]
             public XmlAttribute[] Attributes
             {
-                get => gf;
-                set => gf = value;
+                get => attributes;
+                set => attributes = value;
             }
             [XmlAnyElement]
             public XmlElement[] Elements
             {
-                get => gg;
-                set => gg = value;
+                get => elements;
+                set => elements = value;
             }
         }
     }

@@ -5,18 +5,18 @@ namespace ZusiCLIProject.FileLibrary.Zusi3
 {
     public partial class Landschaft
     {
-        private Animation[] fa;
-        private Verknuepfung[] fb;
-        private XmlAttribute[] fc;
-        private XmlElement[] fd;
+        private Animation[] animationen;
+        private Verknuepfung[] verknuepfungen;
+        private XmlAttribute[] attributes;
+        private XmlElement[] elements;
         /// <summary>
         /// Each Animation child maps to one entry. The array is null when the landscape has none.
         /// </summary>
         [XmlElement("Animation")]
         public Animation[] Animationen
         {
-            get => fa;
-            set => fa = value;
+            get => animationen;
+            set => animationen = value;
         }
         /// <summary>
         /// The XML element name is "Verknuepfte", which differs from the property name.
@@ -24,20 +24,20 @@ namespace ZusiCLIProject.FileLibrary.Zusi3
         [XmlElement("Verknuepfte")]
         public Verknuepfung[] Verknuepfungen
         {
-            get => fb;
-            set => fb = value;
+            get => verknuepfungen;
+            set => verknuepfungen = value;
         }
         [XmlAnyAttribute]
         public XmlAttribute[] Attributes
         {
-            get => fc;
-            set => fc = value;
+            get => attributes;
+            set => attributes = value;
         }
         [XmlAnyElement]
         public XmlElement[] Elements
         {
-            get => fd;
-            set => fd = value;
+            get => elements;
+            set => elements = value;
         }
     }
 }

@@ -10,12 +10,12 @@ namespace ZusiCLIProject.FileLibrary.Zusi3
         /// </summary>
         public class Animation
         {
-            private bool fe;
-            private int ff;
-            private string fg;
-            private AniNrs[] fh;
-            private XmlAttribute[] fi;
-            private XmlElement[] fj;
+            private bool aniLoopen;
+            private int aniID;
+            private string aniBeschreibung;
+            private AniNrs[] aniNummern;
+            private XmlAttribute[] attributes;
+            private XmlElement[] elements;
             /// <summary>
             /// When written, this is emitted as 1 or 0 by the writer in Zusi.Serialize. When read,
             /// the standard XML boolean forms are accepted, which include 1/0 and true/false.
@@ -23,8 +23,8 @@ namespace ZusiCLIProject.FileLibrary.Zusi3
             [XmlAttribute("AniLoopen")]
             public bool AniLoopen
             {
-                get => fe;
-                set => fe = value;
+                get => aniLoopen;
+                set => aniLoopen = value;
             }
             /// <summary>
             /// A missing attribute leaves this at 0, so 0 cannot be told apart from an absent ID.
@@ -32,32 +32,32 @@ namespace ZusiCLIProject.FileLibrary.Zusi3
             [XmlAttribute("AniID")]
             public int AniID
             {
-                get => ff;
-                set => ff = value;
+                get => aniID;
+                set => aniID = value;
             }
             [XmlAttribute("AniBeschreibung")]
             public string AniBeschreibung
             {
-                get => fg;
-                set => fg = value;
+                get => aniBeschreibung;
+                set => aniBeschreibung = value;
             }
             [XmlElement("AniNrs")]
             public AniNrs[] AniNummern
             {
-                get => fh;
-                set => fh = value;
+                get => aniNummern;
+                set => aniNummern = value;
             }
             [XmlAnyAttribute]
             public XmlAttribute[] Attributes
             {
-                get => fi;
-                set => fi = value;
+                get => attributes;
+                set => attributes = value;
             }
             [XmlAnyElement]
             public XmlElement[] Elements
             {
-                get => fj;
-                set => fj = value;
+                get => elements;
+                set => elements = value;
             }
 
             /// <summary>
@@ -66,26 +66,26 @@ namespace ZusiCLIProject.FileLibrary.Zusi3
             /// </summary>
             public class AniNrs
             {
-                private int fk;
-                private XmlAttribute[] fl;
-                private XmlElement[] fm;
+                private int aniNr;
+                private XmlAttribute[] attributes;
+                private XmlElement[] elements;
                 [XmlAttribute("AniNr")]
                 public int AniNr
                 {
-                    get => fk;
-                    set => fk = value;
+                    get => aniNr;
+                    set => aniNr = value;
                 }
                 [XmlAnyAttribute]
                 public XmlAttribute[] Attributes
                 {
-                    get => fl;
-                    set => fl = value;
+                    get => attributes;
+                    set => attributes = value;
                 }
                 [XmlAnyElement]
                 public XmlElement[] Elements
                 {
-                    get => fm;
-                    set => fm = value;
+                    get => elements;
+                    set => elements = value;
                 }
             }
         }

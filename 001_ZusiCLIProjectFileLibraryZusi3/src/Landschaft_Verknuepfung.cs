@@ -10,17 +10,17 @@ namespace ZusiCLIProject.FileLibrary.Zusi3
         /// </summary>
         public class Verknuepfung
         {
-            private Datei fn;
-            private Location fo;
-            private Location fp;
-            private string fq;
-            private XmlAttribute[] fr;
-            private XmlElement[] fs;
+            private Datei datei;
+            private Location location;
+            private Location rotation;
+            private string gruppenName;
+            private XmlAttribute[] attributes;
+            private XmlElement[] elements;
             [XmlElement("Datei")]
             public Datei Datei
             {
-                get => fn;
-                set => fn = value;
+                get => datei;
+                set => datei = value;
             }
             /// <summary>
             /// Location is reused for both the position and the rotation vectors.
@@ -28,14 +28,14 @@ namespace ZusiCLIProject.FileLibrary.Zusi3
             [XmlElement("p")]
             public Location Location
             {
-                get => fo;
-                set => fo = value;
+                get => location;
+                set => location = value;
             }
             [XmlElement("phi")]
             public Location Rotaion
             {
-                get => fp;
-                set => fp = value;
+                get => rotation;
+                set => rotation = value;
             }
             /// <summary>
             /// Null when the attribute is absent, and in that case it is not written on save.
@@ -43,20 +43,20 @@ namespace ZusiCLIProject.FileLibrary.Zusi3
             [XmlAttribute("GruppenName")]
             public string GruppenName
             {
-                get => fq;
-                set => fq = value;
+                get => gruppenName;
+                set => gruppenName = value;
             }
             [XmlAnyAttribute]
             public XmlAttribute[] Attributes
             {
-                get => fr;
-                set => fr = value;
+                get => attributes;
+                set => attributes = value;
             }
             [XmlAnyElement]
             public XmlElement[] Elements
             {
-                get => fs;
-                set => fs = value;
+                get => elements;
+                set => elements = value;
             }
         }
     }

@@ -11,35 +11,35 @@ namespace ZusiCLIProject.FileLibrary.Zusi3
     [XmlType("Zusi")]
     public class Zusi
     {
-        private Strecke[] et;
-        private Landschaft[] eu;
-        private Fahrplan[] ev;
-        private Fuehrerstand[] ew;
-        private XmlAttribute[] ex;
-        private XmlElement[] ey;
+        private Strecke[] strecken;
+        private Landschaft[] landschaften;
+        private Fahrplan[] fahrplaene;
+        private Fuehrerstand[] fuehrerstaende;
+        private XmlAttribute[] attributes;
+        private XmlElement[] elements;
         [XmlElement("Strecke")]
         public Strecke[] Strecken
         {
-            get => et;
-            set => et = value;
+            get => strecken;
+            set => strecken = value;
         }
         [XmlElement("Landschaft")]
         public Landschaft[] Landschaften
         {
-            get => eu;
-            set => eu = value;
+            get => landschaften;
+            set => landschaften = value;
         }
         [XmlElement("Fahrplan")]
         public Fahrplan[] Fahrplaene
         {
-            get => ev;
-            set => ev = value;
+            get => fahrplaene;
+            set => fahrplaene = value;
         }
         [XmlElement("Fuehrerstand")]
         public Fuehrerstand[] Fuehrerstaende
         {
-            get => ew;
-            set => ew = value;
+            get => fuehrerstaende;
+            set => fuehrerstaende = value;
         }
         /// <summary>
         /// Attributes with no mapped property are collected here so that writing the file back
@@ -48,8 +48,8 @@ namespace ZusiCLIProject.FileLibrary.Zusi3
         [XmlAnyAttribute]
         public XmlAttribute[] Attributes
         {
-            get => ex;
-            set => ex = value;
+            get => attributes;
+            set => attributes = value;
         }
         /// <summary>
         /// Unmapped child elements are kept here, so a load followed by a save does not drop parts
@@ -58,8 +58,8 @@ namespace ZusiCLIProject.FileLibrary.Zusi3
         [XmlAnyElement]
         public XmlElement[] Elements
         {
-            get => ey;
-            set => ey = value;
+            get => elements;
+            set => elements = value;
         }
         /// <summary>
         /// Built on first use and then shared by Deserialize and Serialize, because building an
@@ -87,11 +87,11 @@ namespace ZusiCLIProject.FileLibrary.Zusi3
         /// </summary>
         public class XmlWriterReplaceTrueFalse : XmlWriter
         {
-            private XmlWriter ez;
+            private XmlWriter baseWriter;
             public XmlWriter Base
             {
-                get => ez;
-                private set => ez = value;
+                get => baseWriter;
+                private set => baseWriter = value;
             }
 
             public XmlWriterReplaceTrueFalse(XmlWriter base_)
