@@ -168,13 +168,13 @@ namespace ZusiCLIProject.FileLibrary.Zusi3
                 set => datei = value;
             }
             [XmlElement("p")]
-            public Location Locion
+            public Location Location
             {
                 get => location;
                 set => location = value;
             }
             [XmlElement("phi")]
-            public Location Rotaion
+            public Location Rotation
             {
                 get => rotation;
                 set => rotation = value;

@@ -32,7 +32,7 @@ namespace ZusiCLIProject.FileLibrary.Zusi3
                 set => location = value;
             }
             [XmlElement("phi")]
-            public Location Rotaion
+            public Location Rotation
             {
                 get => rotation;
                 set => rotation = value;

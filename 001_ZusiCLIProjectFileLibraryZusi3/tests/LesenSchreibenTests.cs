@@ -68,7 +68,7 @@ namespace ZusiCLIProject.FileLibrary.Zusi3.Tests
             Assert.Equal("Mast", verknuepfung.GruppenName);
             Assert.Equal(@"Signale\Mast.ls3", verknuepfung.Datei.Dateiname);
             Assert.Equal(1f, verknuepfung.Location.X);
-            Assert.Equal(2f, verknuepfung.Rotaion.Z);
+            Assert.Equal(2f, verknuepfung.Rotation.Z);
             Assert.Equal("Neu", landschaft.Attributes[0].Name);
         }
 
@@ -81,8 +81,8 @@ namespace ZusiCLIProject.FileLibrary.Zusi3.Tests
   <Begruessung/>
 </Fahrplan></Zusi>").Fahrplaene[0];
             Assert.Equal(@"Strecken\Nord\Nord.st3", fahrplan.Streckendateien[0].Datei.Dateiname);
-            Assert.Equal(10f, fahrplan.Streckendateien[0].Locion.X);
-            Assert.Equal(1f, fahrplan.Streckendateien[0].Rotaion.Z);
+            Assert.Equal(10f, fahrplan.Streckendateien[0].Location.X);
+            Assert.Equal(1f, fahrplan.Streckendateien[0].Rotation.Z);
             Assert.Equal(@"Fahrplaene\RB.trn", fahrplan.Zugdateien[0].Datei.Dateiname);
             Assert.Equal("Zeitmodus", fahrplan.Attributes[0].Name);
             Assert.Equal("Begruessung", fahrplan.Elements[0].Name);
