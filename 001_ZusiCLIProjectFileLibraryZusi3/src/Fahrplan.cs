@@ -132,7 +132,7 @@ namespace ZusiCLIProject.FileLibrary.Zusi3
                             // Example: the first route uses manual registers 10..12, so they
                             // become 0..2. A second route using 4..4 becomes 3. Ranges that
                             // overlap after shifting cause Add to throw on the duplicate key.
-                            if (id < 5000)
+                            if (id < Strecke.MinAutomatikRegister)
                                 id += minMan - str2.MinUsedManualRegister;
                             else
                                 id += minAuto - str2.MinUsedAutoRegister;

@@ -513,8 +513,8 @@ namespace ZusiCLIProject.FileLibrary.Zusi3 {
             /// </summary>
             public Location ToLocation() {
                 Location Result = new Location();
-                Result.X = (float)(this.WE * 1000);
-                Result.Y = (float)(this.NS * 1000);
+                Result.X = this.WE * 1000;
+                Result.Y = this.NS * 1000;
                 Result.Z = 0.0f;
                 return Result;
             }
