@@ -64,20 +64,20 @@ Public Class ZusiMeldungsfenster
 
     End Sub
 
-    Private Sub RefindFehlersuche(ByVal ae2F As AutomationElement)
+    Private Sub RefindFehlersuche(ByVal fehlersuchefenster As AutomationElement)
 
     End Sub
 
-    Private Sub RefindMeldungsfenster(ByVal ae2R As AutomationElement)
+    Private Sub RefindMeldungsfenster(ByVal hauptfenster As AutomationElement)
         ' Tabcontrol in der zweiten Ebene finden
 
-        Dim ae2Ra As AutomationElementCollection = ae2R.FindAll(TreeScope.Children, Condition.TrueCondition)
+        Dim hauptfensterXPs As AutomationElementCollection = hauptfenster.FindAll(TreeScope.Children, Condition.TrueCondition)
         Dim meldungenTC As AutomationElementCollection = Nothing
-        Dim aa As AutomationElement
+        Dim kindXP As AutomationElement
         ' Stops at the first child holding a "Meldungen" element. With no children, meldungenTC
         ' stays Nothing and nothing changes.
-        For Each aa In ae2Ra
-            meldungenTC = aa.FindAll(TreeScope.Children, New PropertyCondition(AutomationElement.NameProperty, "Meldungen"))
+        For Each kindXP In hauptfensterXPs
+            meldungenTC = kindXP.FindAll(TreeScope.Children, New PropertyCondition(AutomationElement.NameProperty, "Meldungen"))
             If meldungenTC.Count > 0 Then Exit For
         Next
 
@@ -99,33 +99,33 @@ Public Class ZusiMeldungsfenster
     Public ReadOnly Property IsAlive()
         Get
             If Me.Meldungsfenster Is Nothing Then Return False
-            Dim ffXPs As AutomationElementCollection = Me.Meldungsfenster.FindAll(TreeScope.Children, Condition.TrueCondition)
-            Dim fensterXP_Array(ffXPs.Count - 1) As AutomationElement
-            ffXPs.CopyTo(fensterXP_Array, 0)
-            Return fensterXP_Array.Length > 0
+            Dim tabXPs As AutomationElementCollection = Me.Meldungsfenster.FindAll(TreeScope.Children, Condition.TrueCondition)
+            Dim tabXP_Array(tabXPs.Count - 1) As AutomationElement
+            tabXPs.CopyTo(tabXP_Array, 0)
+            Return tabXP_Array.Length > 0
         End Get
     End Property
 
     Public Function GetMeldungen(ByVal all As Boolean) As List(Of String)
 
-        Dim ff2XP_Array As AutomationElementCollection = Me.Meldungsfenster.FindAll(TreeScope.Children, Condition.TrueCondition)
-        Dim ff3_Array(ff2XP_Array.Count - 1) As AutomationElement
-        ff2XP_Array.CopyTo(ff3_Array, 0)
+        Dim tabXPs As AutomationElementCollection = Me.Meldungsfenster.FindAll(TreeScope.Children, Condition.TrueCondition)
+        Dim tabXP_Array(tabXPs.Count - 1) As AutomationElement
+        tabXPs.CopyTo(tabXP_Array, 0)
 
         ' Only the first child is read. At least one must exist, which IsAlive checks.
-        Dim ff4XP_Array As AutomationElementCollection = ff3_Array(0).FindAll(TreeScope.Children, Condition.TrueCondition)
-        Dim ff5_Array(ff4XP_Array.Count - 1) As AutomationElement
-        ff4XP_Array.CopyTo(ff5_Array, 0)
+        Dim listeXPs As AutomationElementCollection = tabXP_Array(0).FindAll(TreeScope.Children, Condition.TrueCondition)
+        Dim listeXP_Array(listeXPs.Count - 1) As AutomationElement
+        listeXPs.CopyTo(listeXP_Array, 0)
 
 
         Dim LstString As New List(Of String)
         Dim ae As AutomationElement
         Dim meldungsStr As String
-        Dim ff5_ControlType As ControlType
-        For Each ae In ff5_Array
-            ff5_ControlType = ae.GetCurrentPropertyValue(AutomationElement.ControlTypeProperty)
-            ' Only children with control type id 50007 count as messages.
-            If ff5_ControlType.Id = 50007 Then
+        Dim aeControlType As ControlType
+        For Each ae In listeXP_Array
+            aeControlType = ae.GetCurrentPropertyValue(AutomationElement.ControlTypeProperty)
+            ' Only list items count as messages.
+            If aeControlType.Id = ControlType.ListItem.Id Then
                 meldungsStr = CStr(ae.GetCurrentPropertyValue(AutomationElement.NameProperty))
 
                 ' Abbruch wenn es schon als Delta vorhanden war.

@@ -19,6 +19,8 @@ Public Class AutomationProperty
 End Class
 
 Public Class ControlType
+    Public Shared ReadOnly ListItem As New ControlType(50007)
+
     Public ReadOnly Property Id As Integer
 
     Friend Sub New(id As Integer)
